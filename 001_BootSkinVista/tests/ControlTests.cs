@@ -10,7 +10,7 @@ namespace BootSkinVista.Tests
 {
 	public class ControlTests
 	{
-		static void Raise(Control control, string handler, EventArgs e)
+		internal static void Raise(Control control, string handler, EventArgs e)
 		{
 			control.GetType().GetMethod(handler, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(control, new object[] { e });
 		}

@@ -3,7 +3,6 @@ using System.Configuration;
 using System.IO;
 using System.Linq;
 using System.Net;
-using System.Reflection;
 using System.Text;
 using System.Windows.Forms;
 using Brinenor.BootSkinVista.SdBootLib.Tests;
@@ -47,7 +46,7 @@ namespace BootSkinVista.Tests
 
 		static void Click(Control control)
 		{
-			typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(control, new object[] { EventArgs.Empty });
+			ControlTests.Raise(control, "OnClick", EventArgs.Empty);
 		}
 
 		static string Status(Form form)
