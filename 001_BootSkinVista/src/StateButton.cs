@@ -152,12 +152,11 @@ namespace BootSkinVista
         /// </summary>
         protected override void OnPaint(PaintEventArgs pevent)
         {
-            // Custom drawing runs only when the current state has a picture. MouseOver with tile
-            // drawing on falls through to the else branch, while Pressed and Selected take this
-            // path even with tile drawing on, because && binds tighter than ||.
-            if (_tileDrawing == false && _state == ButtonState.MouseOver && _mouseOverImage != null
+            // The stretched drawing runs only with tile drawing off and a picture for the current
+            // state; with tile drawing on every state takes the tiled else branch.
+            if (_tileDrawing == false && (_state == ButtonState.MouseOver && _mouseOverImage != null
                 || (_state == ButtonState.Pressed && _pressedImage != null)
-                || _state == ButtonState.Selected && _selectedImage != null)
+                || _state == ButtonState.Selected && _selectedImage != null))
             {
                 // The background is painted first so a faded or transparent picture blends over it
                 // rather than over stale pixels.
@@ -202,6 +201,9 @@ namespace BootSkinVista
                     // too, unlike the tiled path.
                     pevent.Graphics.DrawImage(image, ClientRectangle, 0, 0,
                         image.Width, image.Height, GraphicsUnit.Pixel, imageAttrib);
+
+                    if (imageAttrib != null)
+                        imageAttrib.Dispose();
                 }
 
                 StringFormat format = new StringFormat();
@@ -257,6 +259,7 @@ namespace BootSkinVista
                 {
                     pevent.Graphics.DrawString(this.Text, Font, brush, rectText, format);
                 }
+                format.Dispose();
             }
             else
             {
@@ -342,6 +345,7 @@ namespace BootSkinVista
                 {
                     pevent.Graphics.DrawString(this.Text, Font, brush, rectText, format);
                 }
+                format.Dispose();
             }
         }
 

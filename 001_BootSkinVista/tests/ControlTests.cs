@@ -65,6 +65,21 @@ namespace BootSkinVista.Tests
 					StateButton.Draw(g, picture, 0, 0, 60, 40, Padding.Empty, new Padding(3), 128);
 				}
 				Assert.InRange(target.GetPixel(30, 20).A, 126, 130);
+
+				// A button with tile drawing on tiles its Selected picture too: the top edge next to
+				// the red corner stays white instead of stretching the corner.
+				using (StateButton button = new StateButton())
+				using (Graphics g = Graphics.FromImage(target))
+				{
+					button.Size = target.Size;
+					button.Margin = Padding.Empty;
+					button.Padding = new Padding(3);
+					button.UseTileDrawing = true;
+					button.SelectedStateImage = (Bitmap)picture.Clone();
+					button.ButtonState = ButtonState.Selected;
+					Raise(button, "OnPaint", new PaintEventArgs(g, button.ClientRectangle));
+				}
+				Assert.Equal(Color.White.ToArgb(), target.GetPixel(8, 1).ToArgb());
 			}
 		}
 
