@@ -107,26 +107,32 @@ namespace BootSkinVista
 					e.Graphics.DrawRectangle(p, ClientRectangle);
 				}
 			}
+			// The constructor and Header setter accept null; an item without a header draws only
+			// its selection.
+			if(_fileHeader == null)
+				return;
 			// The preview takes the top two thirds of the client area inside a 4-pixel margin; at
-			// 120x90 it is 112x60 at (4,4). Painting assumes a non-null header, though the
-			// constructor and Header setter accept null.
+			// 120x90 it is 112x60 at (4,4).
 			Rectangle r = new Rectangle(4, 4, Width - 8, (2 * (Height / 3)));
 			e.Graphics.DrawImage(_fileHeader.PreviewImage, r);
 			SizeF titleSize = e.Graphics.MeasureString(_fileHeader.Title, Font);
 			// The author line uses a font 4 points smaller than the control font, so a control
 			// font of 4 points or less gives a size that is not positive.
-			SizeF authorSize = e.Graphics.MeasureString(_fileHeader.Author, new Font(Font.FontFamily, Font.Size - 4));
-			RectangleF titleRect = new RectangleF(4, r.Bottom + 10, Width - 8, titleSize.Height);
-			StringFormat sFormat = new StringFormat();
-			sFormat.LineAlignment = StringAlignment.Center;
-			sFormat.Trimming = StringTrimming.EllipsisCharacter;
-			using(Brush b = new SolidBrush(Color.FromArgb(40, 90, 170)))
+			using(Font authorFont = new Font(Font.FontFamily, Font.Size - 4))
+			using(StringFormat sFormat = new StringFormat())
 			{
-				e.Graphics.DrawString(_fileHeader.Title, Font, b, titleRect, sFormat);
-			}
-			using(Brush b = new SolidBrush(ForeColor))
-			{
-				e.Graphics.DrawString(_fileHeader.Author, new Font(Font.FontFamily, Font.Size - 4), b, new RectangleF(4, titleRect.Bottom + 4, Width - 8, authorSize.Height), sFormat);
+				SizeF authorSize = e.Graphics.MeasureString(_fileHeader.Author, authorFont);
+				RectangleF titleRect = new RectangleF(4, r.Bottom + 10, Width - 8, titleSize.Height);
+				sFormat.LineAlignment = StringAlignment.Center;
+				sFormat.Trimming = StringTrimming.EllipsisCharacter;
+				using(Brush b = new SolidBrush(Color.FromArgb(40, 90, 170)))
+				{
+					e.Graphics.DrawString(_fileHeader.Title, Font, b, titleRect, sFormat);
+				}
+				using(Brush b = new SolidBrush(ForeColor))
+				{
+					e.Graphics.DrawString(_fileHeader.Author, authorFont, b, new RectangleF(4, titleRect.Bottom + 4, Width - 8, authorSize.Height), sFormat);
+				}
 			}
 		}
 

@@ -1,5 +1,6 @@
 using System;
 using System.Configuration;
+using System.Drawing;
 using System.IO;
 using System.Linq;
 using System.Net;
@@ -79,6 +80,12 @@ namespace BootSkinVista.Tests
 				Assert.Equal(new[] { "Aurora", "Night" }, items.Select(i => i.Header.Title).OrderBy(t => t));
 				Assert.All(items, i => Assert.Equal(Path.Combine(_skins, i.Header.Title + ".sdboot"), i.FilePath));
 				Assert.Equal("No skin selected.", Status(form));
+
+				// Items paint, also one whose header is null.
+				using (Bitmap bitmap = new Bitmap(120, 120))
+				using (Graphics g = Graphics.FromImage(bitmap))
+					foreach (BootSkinListItem item in items.Concat(new[] { new BootSkinListItem("none.sdboot", null) }))
+						ControlTests.Raise(item, "OnPaint", new PaintEventArgs(g, item.ClientRectangle));
 			}
 		}
 
