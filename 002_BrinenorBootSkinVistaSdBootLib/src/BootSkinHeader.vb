@@ -93,7 +93,7 @@ Public Class BootSkinHeader
                 i += 1
             End While
         Else
-            stream.WriteByte(Convert.ToByte(-1))
+            stream.WriteByte(&H0)
         End If
 
         If (Not (_author Is Nothing)) Then
@@ -105,7 +105,7 @@ Public Class BootSkinHeader
                 i += 1
             End While
         Else
-            stream.WriteByte(Convert.ToByte(-1))
+            stream.WriteByte(&H0)
         End If
 
         Dim memoryStream As MemoryStream = New MemoryStream()
@@ -195,12 +195,15 @@ Public Class BootSkinHeader
 
         Dim memoryStream As MemoryStream = New MemoryStream(imageBuffer)
 
+        ' The image reads from its stream for its whole life, so the stream is closed only when
+        ' no image is made.
         Try
             _previewImage = Image.FromStream(memoryStream)
-        Finally
+        Catch
             If (Not (memoryStream Is Nothing)) Then
                 memoryStream.Dispose()
             End If
+            Throw
         End Try
     End Sub
 

@@ -141,35 +141,42 @@ Public Module SdBootLib
                 Dim tempZipFile = Path.GetTempFileName()
                 Dim tempWimFile = Path.GetTempFileName()
 
-                Using binReader = New BinaryReader(packedData)
-                    Using decryptedStream = New MemoryStream(binReader.ReadBytes(CInt(binReader.BaseStream.Length - binReader.BaseStream.Position)), False)
-                        Using bootZipFile = New FileStream(tempZipFile, FileMode.Truncate, FileAccess.Write, FileShare.None)
+                Try
+                    Using binReader = New BinaryReader(packedData)
+                        Using decryptedStream = New MemoryStream(binReader.ReadBytes(CInt(binReader.BaseStream.Length - binReader.BaseStream.Position)), False)
+                            Using bootZipFile = New FileStream(tempZipFile, FileMode.Truncate, FileAccess.Write, FileShare.None)
 
-                            EnsureCryptography()
+                                EnsureCryptography()
 
-                            Using decrypt = New CryptoStream(bootZipFile, cypher.CreateDecryptor(), CryptoStreamMode.Write)
-                                decryptedStream.WriteTo(decrypt)
+                                Using decrypt = New CryptoStream(bootZipFile, cypher.CreateDecryptor(), CryptoStreamMode.Write)
+                                    decryptedStream.WriteTo(decrypt)
+                                End Using
                             End Using
                         End Using
                     End Using
-                End Using
 
-                Using inputZip = New FileStream(tempZipFile, FileMode.Open, FileAccess.Read, FileShare.None)
-                    Using wim = New FileStream(tempWimFile, FileMode.OpenOrCreate, FileAccess.Write, FileShare.None)
+                    Using inputZip = New FileStream(tempZipFile, FileMode.Open, FileAccess.Read, FileShare.None)
+                        Using wim = New FileStream(tempWimFile, FileMode.OpenOrCreate, FileAccess.Write, FileShare.None)
 
-                        Using zipWim = New ZipInputStream(inputZip)
-                            zipWim.GetNextEntry()
+                            Using zipWim = New ZipInputStream(inputZip)
+                                zipWim.GetNextEntry()
 
-                            Dim datum = zipWim.ReadByte()
+                                Dim datum = zipWim.ReadByte()
 
-                            While (-1 <> datum)
-                                wim.WriteByte(Convert.ToByte(datum))
-                                datum = zipWim.ReadByte()
-                            End While
-                            zipWim.CloseEntry()
+                                While (-1 <> datum)
+                                    wim.WriteByte(Convert.ToByte(datum))
+                                    datum = zipWim.ReadByte()
+                                End While
+                                zipWim.CloseEntry()
+                            End Using
                         End Using
                     End Using
-                End Using
+                Catch
+                    ' A failed decryption or unzip leaves no temp file behind.
+                    File.Delete(tempZipFile)
+                    File.Delete(tempWimFile)
+                    Throw
+                End Try
 
                 File.Delete(tempZipFile)
 

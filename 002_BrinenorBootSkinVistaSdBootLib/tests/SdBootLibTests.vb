@@ -49,15 +49,21 @@ Public Class SdBootLibTests
         Dim stream As New MemoryStream()
         Using written As New BootSkinHeader("Night", "Sam", Image.FromStream(png))
             written.WriteToStream(stream)
+            written.Title = Nothing
+            written.Author = Nothing
+            written.WriteToStream(stream)
         End Using
         stream.WriteByte(&H5A)
 
         stream.Seek(0, SeekOrigin.Begin)
-        Using read As New BootSkinHeader()
+        Using read As New BootSkinHeader(), readEmpty As New BootSkinHeader()
             read.ReadFromStream(stream)
             Assert.Equal("Night", read.Title)
             Assert.Equal("Sam", read.Author)
             Assert.Equal(New Size(5, 4), read.PreviewImage.Size)
+            readEmpty.ReadFromStream(stream)
+            Assert.Equal("", readEmpty.Title)
+            Assert.Equal("", readEmpty.Author)
         End Using
         Assert.Equal(&H5A, stream.ReadByte())
     End Sub
