@@ -42,20 +42,20 @@ namespace BootSkinVista
 
 			// Matches processes by the name "BootSkin"; with two or more and no arguments, this
 			// start brings the other window forward and exits.
-			Process[] cProcesses = Process.GetProcessesByName("BootSkin");
-			if (cProcesses != null)
-				if (cProcesses.Length > 1 && (args == null || args.Length == 0))
+			Process[] processes = Process.GetProcessesByName("BootSkin");
+			if (processes != null)
+				if (processes.Length > 1 && (args == null || args.Length == 0))
 				{
 					int currentId = Process.GetCurrentProcess().Id;
 					// Picks whichever of the first two matches is not this process; with three or
 					// more, which other is chosen is not fixed.
-					Process otherProcess = cProcesses[0].Id == currentId ? cProcesses[1] : cProcesses[0];
-					IntPtr pluginWindow = otherProcess.MainWindowHandle;
-					ShowWindow(pluginWindow, (int)SW.SW_SHOW);
+					Process otherProcess = processes[0].Id == currentId ? processes[1] : processes[0];
+					IntPtr otherWindow = otherProcess.MainWindowHandle;
+					ShowWindow(otherWindow, (int)SW.SW_SHOW);
 					// SW_SHOW alone does not restore a minimized window, so SC_RESTORE is also
 					// sent before activating it.
-					SendMessage(pluginWindow, WM_SYSCOMMAND, (IntPtr)SC.SC_RESTORE, IntPtr.Zero);
-					SetForegroundWindow(pluginWindow);
+					SendMessage(otherWindow, WM_SYSCOMMAND, (IntPtr)SC.SC_RESTORE, IntPtr.Zero);
+					SetForegroundWindow(otherWindow);
 					return;
 				}
 			
