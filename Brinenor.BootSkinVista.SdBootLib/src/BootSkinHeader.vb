@@ -148,8 +148,8 @@ Public Class BootSkinHeader
             Throw New FormatException()
         End If
 
-        Dim B As Integer = stream.ReadByte()
-        If ((&H1) <> B) Then
+        Dim formatVersion As Integer = stream.ReadByte()
+        If ((&H1) <> formatVersion) Then
             Throw New FormatException()
         End If
 

@@ -36,13 +36,13 @@ Public Module SdBootLib
 
         Dim i As Byte = 0
         While (i <= 15)
-            secretKey(i) = CType((ascii(i) + i), Byte)
+            secretKey(i) = ascii(i) + i
             i += 1
         End While
 
         i = 16
         While (i <= 31)
-            secretIV(i - 16) = CType((ascii(i) + i), Byte)
+            secretIV(i - 16) = ascii(i) + i
             i += 1
         End While
 
@@ -78,7 +78,7 @@ Public Module SdBootLib
                 Using fileStream = New FileStream(sdBootFilePath, FileMode.Open, FileAccess.Read, FileShare.Read)
                     Dim result = fileStream.ReadByte()
 
-                    While ((&HFFFFFFFF) <> result)
+                    While (-1 <> result)
                         memoryStream.WriteByte(Convert.ToByte(result))
                         result = fileStream.ReadByte()
                     End While
